@@ -139,7 +139,8 @@ Public Class SqlServerStandIn
         Throw New NotSupportedException($"TDS type 0x{type:X2}")
     End Function
 
-    ' Keeps a CREATE PROCEDURE; runs anything else on SQLite, with IDENTITY columns as rowid aliases.
+    ' Keeps a CREATE PROCEDURE; runs anything else on SQLite, with IDENTITY keys as rowid aliases that,
+    ' as on SQL Server, never hand out a number again.
     Private Sub RunBatch(sql As String, out As Tokens)
         sql = Regex.Replace(sql, "^\s*--.*$", "", RegexOptions.Multiline)
         Dim create = Regex.Match(sql, "^\s*CREATE\s+PROC(?:EDURE)?\s+(\w+)(.*?)\bAS\b(.*)$", RegexOptions.Singleline Or RegexOptions.IgnoreCase)
@@ -147,7 +148,7 @@ Public Class SqlServerStandIn
             Dim params = From p As Match In Regex.Matches(create.Groups(2).Value, "@\w+") Select p.Value
             procedures(create.Groups(1).Value) = (params.ToArray(), create.Groups(3).Value)
         Else
-            RunStatements(Regex.Replace(sql, "\bINT\s+IDENTITY\s*\(\s*1\s*,\s*1\s*\)", "INTEGER", RegexOptions.IgnoreCase), Nothing, out, &HFD)
+            RunStatements(Regex.Replace(sql, "\bINT\s+IDENTITY\s*\(\s*1\s*,\s*1\s*\)\s+PRIMARY\s+KEY", "INTEGER PRIMARY KEY AUTOINCREMENT", RegexOptions.IgnoreCase), Nothing, out, &HFD)
         End If
     End Sub
 
