@@ -200,10 +200,13 @@ Public Class Quiz
         command.CommandText = "QuizeTime"
         command.Connection = conne
         conne.Open()
-        ' ExecuteScalar reads the first column of the first row. With no row it returns Nothing
-        ' and CInt gives 0. A NULL value comes back as DBNull, and CInt throws.
-        QuizeTime = CInt(command.ExecuteScalar())
-        conne.Close()
+        Try
+            ' ExecuteScalar reads the first column of the first row. With no row it returns Nothing
+            ' and CInt gives 0. A NULL value comes back as DBNull, and CInt throws.
+            QuizeTime = CInt(command.ExecuteScalar())
+        Finally
+            conne.Close()
+        End Try
         ' Inside a Function its own name is the return variable, so this returns the value
         ' assigned above.
         Return QuizeTime
@@ -222,11 +225,14 @@ Public Class Quiz
         command.Connection = conne
         Dim dAdapt As New SqlDataAdapter
         conne.Open()
-        ' The Object from ExecuteScalar converts to DateTime implicitly, which compiles only with
-        ' Option Strict Off. No row gives Nothing, which becomes DateTime.MinValue. A NULL value
-        ' gives DBNull, and the conversion throws.
-        StartT = command.ExecuteScalar
-        conne.Close()
+        Try
+            ' The Object from ExecuteScalar converts to DateTime implicitly, which compiles only with
+            ' Option Strict Off. No row gives Nothing, which becomes DateTime.MinValue. A NULL value
+            ' gives DBNull, and the conversion throws.
+            StartT = command.ExecuteScalar
+        Finally
+            conne.Close()
+        End Try
         Return StartT
     End Function
 
@@ -282,8 +288,11 @@ Public Class Quiz
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
         conne.Open()
-        QuizeReplay = command.ExecuteScalar
-        conne.Close()
+        Try
+            QuizeReplay = command.ExecuteScalar
+        Finally
+            conne.Close()
+        End Try
         Return QuizeReplay
     End Function
     ''' <summary>
@@ -300,8 +309,11 @@ Public Class Quiz
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
         conne.Open()
-        cheakqizetime = command.ExecuteScalar
-        conne.Close()
+        Try
+            cheakqizetime = command.ExecuteScalar
+        Finally
+            conne.Close()
+        End Try
         Return cheakqizetime
 
 
@@ -363,8 +375,11 @@ Public Class Quiz
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
         conne.Open()
-        checkGroupname = command.ExecuteScalar
-        conne.Close()
+        Try
+            checkGroupname = command.ExecuteScalar
+        Finally
+            conne.Close()
+        End Try
         Return checkGroupname
     End Function
     ''' <summary>
@@ -400,8 +415,11 @@ Public Class Quiz
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
         conne.Open()
-        checkifinGroup = command.ExecuteScalar()
-        conne.Close()
+        Try
+            checkifinGroup = command.ExecuteScalar()
+        Finally
+            conne.Close()
+        End Try
         Return checkifinGroup
 
     End Function
@@ -422,8 +440,11 @@ Public Class Quiz
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
         conne.Open()
-        checkifinMoreGroup = command.ExecuteScalar()
-        conne.Close()
+        Try
+            checkifinMoreGroup = command.ExecuteScalar()
+        Finally
+            conne.Close()
+        End Try
         Return checkifinMoreGroup
     End Function
 
@@ -443,8 +464,11 @@ Public Class Quiz
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
         conne.Open()
-        checkGroupCapactiy = command.ExecuteScalar()
-        conne.Close()
+        Try
+            checkGroupCapactiy = command.ExecuteScalar()
+        Finally
+            conne.Close()
+        End Try
         Return checkGroupCapactiy
 
     End Function
@@ -539,8 +563,11 @@ Public Class Quiz
         command.CommandText = "selectmax"
         command.Connection = conne
         conne.Open()
-        Quizemax = command.ExecuteScalar
-        conne.Close()
+        Try
+            Quizemax = command.ExecuteScalar
+        Finally
+            conne.Close()
+        End Try
         Return Quizemax
     End Function
     ''' <summary>
@@ -561,10 +588,13 @@ Public Class Quiz
         da.SelectCommand = cmd
         da.SelectCommand = cmd
         conn.Open()
-        ' No matching row makes ExecuteScalar return Nothing, and CInt gives 0; a NULL count value
-        ' throws.
-        countQuiz = CInt(cmd.ExecuteScalar())
-        conn.Close()
+        Try
+            ' No matching row makes ExecuteScalar return Nothing, and CInt gives 0; a NULL count value
+            ' throws.
+            countQuiz = CInt(cmd.ExecuteScalar())
+        Finally
+            conn.Close()
+        End Try
         Return countQuiz
 
 

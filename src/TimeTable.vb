@@ -142,8 +142,11 @@ Public Class TimeTable
 
 
         SQL.Open()
-        GetInstructorName2 = sqlCmd.ExecuteScalar
-        SQL.Close()
+        Try
+            GetInstructorName2 = sqlCmd.ExecuteScalar
+        Finally
+            SQL.Close()
+        End Try
 
     End Function
 
@@ -217,8 +220,11 @@ Public Class TimeTable
         sqlCmd.Connection = SQL
 
         SQL.Open()
-        checkvalidcoursepass = sqlCmd.ExecuteScalar
-        SQL.Close()
+        Try
+            checkvalidcoursepass = sqlCmd.ExecuteScalar
+        Finally
+            SQL.Close()
+        End Try
     End Function
 
     Function updateCoursestate() As DataSet

@@ -212,8 +212,11 @@ Public Class student
         Sqlcmd.Connection = Sql
 
         Sql.Open()
-        GetstudentName = Sqlcmd.ExecuteScalar
-        Sql.Close()
+        Try
+            GetstudentName = Sqlcmd.ExecuteScalar
+        Finally
+            Sql.Close()
+        End Try
     End Function
 
     Function Getvalidstudent() As Integer
@@ -229,8 +232,11 @@ Public Class student
         Sqlcmd.Connection = sqlCon
 
         sqlCon.Open()
-        Getvalidstudent = Sqlcmd.ExecuteScalar
-        sqlCon.Close()
+        Try
+            Getvalidstudent = Sqlcmd.ExecuteScalar
+        Finally
+            sqlCon.Close()
+        End Try
     End Function
 
     Public Function changepasswordstudent() As DataSet

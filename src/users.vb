@@ -42,9 +42,11 @@ Public Class users
 
         sqlCon.Open()
         Dim NumOfResult As Integer
-        NumOfResult = sqlcmd.ExecuteScalar
-
-        sqlCon.Close()
+        Try
+            NumOfResult = sqlcmd.ExecuteScalar
+        Finally
+            sqlCon.Close()
+        End Try
         Dim r As Integer
         Select Case NumOfResult
             Case 1
@@ -72,9 +74,11 @@ Public Class users
 
         sqlCon.Open()
         Dim NumOfResult As Integer
-        NumOfResult = sqlcmd.ExecuteScalar
-
-        sqlCon.Close()
+        Try
+            NumOfResult = sqlcmd.ExecuteScalar
+        Finally
+            sqlCon.Close()
+        End Try
         Dim r As Integer
         Select Case NumOfResult
             Case 2
