@@ -190,7 +190,6 @@ Public Class Quiz
     ''' range.
     ''' </summary>
     Function QuizeTime() As Integer
-        Dim newline As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -216,14 +215,12 @@ Public Class Quiz
     ''' Reads one scalar for QuizID as a DateTime.
     ''' </summary>
     Function StartT() As DateTime
-        Dim newQuiz As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
         command.Parameters.Add("@QuizID", SqlDbType.Int).Value = _QuizID
         command.CommandText = "FinishTime"
         command.Connection = conne
-        Dim dAdapt As New SqlDataAdapter
         conne.Open()
         Try
             ' The Object from ExecuteScalar converts to DateTime implicitly, which compiles only with
@@ -277,7 +274,6 @@ Public Class Quiz
     ''' value throws.
     ''' </summary>
     Function QuizeReplay() As Integer
-        Dim newGrades As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -285,8 +281,6 @@ Public Class Quiz
         command.Parameters.Add("@StudentNo", SqlDbType.NVarChar).Value = _StudentNo
         command.CommandText = "QuizeReplay"
         command.Connection = conne
-        Dim dAdapt As New SqlDataAdapter
-        dAdapt.SelectCommand = command
         conne.Open()
         Try
             QuizeReplay = command.ExecuteScalar
@@ -299,15 +293,12 @@ Public Class Quiz
     ''' Same conversion rules as StartT: no row gives DateTime.MinValue, NULL throws.
     ''' </summary>
     Function cheakqizetime() As DateTime
-        Dim newGradesTIME As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
         command.Parameters.Add("@QuizID", SqlDbType.Int).Value = _QuizID
         command.CommandText = "checktimequize"
         command.Connection = conne
-        Dim dAdapt As New SqlDataAdapter
-        dAdapt.SelectCommand = command
         conne.Open()
         Try
             cheakqizetime = command.ExecuteScalar
@@ -363,7 +354,6 @@ Public Class Quiz
     ''' Integer conversion.
     ''' </summary>
     Function checkGroupname() As Integer
-        Dim newgroup As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -372,8 +362,6 @@ Public Class Quiz
         command.Parameters.Add("@CourseNo", SqlDbType.Int).Value = _CourseNo
         command.CommandText = "checkGroupname"
         command.Connection = conne
-        Dim dAdapt As New SqlDataAdapter
-        dAdapt.SelectCommand = command
         conne.Open()
         Try
             checkGroupname = command.ExecuteScalar
@@ -404,7 +392,6 @@ Public Class Quiz
     ''' </summary>
     Function checkifinGroup() As Integer
 
-        Dim joine As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -412,8 +399,6 @@ Public Class Quiz
         command.Parameters.Add("@groupID", SqlDbType.Int).Value = _groupID
         command.CommandText = "CheckIfMeInGroup"
         command.Connection = conne
-        Dim dAdapt As New SqlDataAdapter
-        dAdapt.SelectCommand = command
         conne.Open()
         Try
             checkifinGroup = command.ExecuteScalar()
@@ -428,7 +413,6 @@ Public Class Quiz
     ''' Scalar for StudentNo within one instructor's course; no row gives 0, a NULL value throws.
     ''' </summary>
     Function checkifinMoreGroup() As Integer
-        Dim joine As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -437,8 +421,6 @@ Public Class Quiz
         command.Parameters.Add("@CourseNo", SqlDbType.Int).Value = _CourseNo
         command.CommandText = "checkIfStInMoreGroup"
         command.Connection = conne
-        Dim dAdapt As New SqlDataAdapter
-        dAdapt.SelectCommand = command
         conne.Open()
         Try
             checkifinMoreGroup = command.ExecuteScalar()
@@ -452,7 +434,6 @@ Public Class Quiz
     ''' Scalar for groupID within one instructor's course; no row gives 0, a NULL value throws.
     ''' </summary>
     Function checkGroupCapactiy() As Integer
-        Dim joine As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -461,8 +442,6 @@ Public Class Quiz
         command.Parameters.Add("@CourseNo", SqlDbType.Int).Value = _CourseNo
         command.CommandText = "checkGroupCapacity"
         command.Connection = conne
-        Dim dAdapt As New SqlDataAdapter
-        dAdapt.SelectCommand = command
         conne.Open()
         Try
             checkGroupCapactiy = command.ExecuteScalar()
@@ -555,7 +534,6 @@ Public Class Quiz
     ''' Scalar for QuizID, converted implicitly to Integer: no row gives 0, a NULL value throws.
     ''' </summary>
     Function Quizemax() As Integer
-        Dim newGradesTIME As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -575,7 +553,6 @@ Public Class Quiz
     ''' Title left as Nothing fails as a parameter not supplied.
     ''' </summary>
     Function countQuiz() As Integer
-        Dim ds As New DataSet
         Dim conn As New SqlConnection(con)
         Dim cmd As New SqlCommand
         cmd.CommandType = CommandType.StoredProcedure
@@ -584,9 +561,6 @@ Public Class Quiz
         cmd.Parameters.Add("@CourseNo", SqlDbType.Int).Value = _CourseNo
         cmd.CommandText = "countQuiz"
         cmd.Connection = conn
-        Dim da As New SqlDataAdapter
-        da.SelectCommand = cmd
-        da.SelectCommand = cmd
         conn.Open()
         Try
             ' No matching row makes ExecuteScalar return Nothing, and CInt gives 0; a NULL count value

@@ -131,7 +131,6 @@ Public Class TimeTable
 
     Public Function GetInstructorName2() As String
         Dim SQL As SqlConnection
-        Dim ds As New DataSet
         SQL = New SqlConnection(con)
 
         Dim sqlCmd As New SqlCommand
@@ -208,7 +207,6 @@ Public Class TimeTable
 
     Public Function checkvalidcoursepass() As Integer
         Dim SQL As SqlConnection
-        Dim ds As New DataSet
         SQL = New SqlConnection(con)
 
         Dim sqlCmd As New SqlCommand

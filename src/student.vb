@@ -201,7 +201,6 @@ Public Class student
     End Property
 
     Public Function GetstudentName() As String
-        Dim ds As New DataSet
         Dim Sql As SqlConnection
         Sql = New SqlConnection(con)
 
@@ -220,7 +219,6 @@ Public Class student
     End Function
 
     Function Getvalidstudent() As Integer
-        Dim ds As New DataSet
         Dim sqlCon As SqlConnection
 
         sqlCon = New SqlConnection(con)

@@ -37,9 +37,6 @@ Public Class users
         sqlcmd.CommandText = "Login"
         sqlcmd.Connection = sqlCon
 
-        Dim sqlDa As New SqlDataAdapter
-        sqlDa.SelectCommand = sqlcmd
-
         sqlCon.Open()
         Dim NumOfResult As Integer
         Try
@@ -68,9 +65,6 @@ Public Class users
         sqlcmd.Parameters.Add("@Loginpwd", SqlDbType.NVarChar).Value = _UserPassowrd
         sqlcmd.CommandText = "Login2"
         sqlcmd.Connection = sqlCon
-
-        Dim sqlDa As New SqlDataAdapter
-        sqlDa.SelectCommand = sqlcmd
 
         sqlCon.Open()
         Dim NumOfResult As Integer
