@@ -200,9 +200,9 @@ Public Class Quiz
         command.Connection = conne
         conne.Open()
         Try
-            ' ExecuteScalar reads the first column of the first row. With no row it returns Nothing
-            ' and CInt gives 0. A NULL value comes back as DBNull, and CInt throws.
-            QuizeTime = CInt(command.ExecuteScalar())
+            ' ExecuteScalar reads the first column of the first row. With no row it returns Nothing,
+            ' which converts to 0. A NULL value comes back as DBNull, and the conversion throws.
+            QuizeTime = command.ExecuteScalar()
         Finally
             conne.Close()
         End Try
@@ -563,9 +563,9 @@ Public Class Quiz
         cmd.Connection = conn
         conn.Open()
         Try
-            ' No matching row makes ExecuteScalar return Nothing, and CInt gives 0; a NULL count value
-            ' throws.
-            countQuiz = CInt(cmd.ExecuteScalar())
+            ' No matching row makes ExecuteScalar return Nothing, which converts to 0; a NULL count
+            ' value throws.
+            countQuiz = cmd.ExecuteScalar()
         Finally
             conn.Close()
         End Try
