@@ -457,7 +457,7 @@ Public Class Quiz
     ''' supplied.
     ''' </summary>
     Function DeletMeFromgroup() As DataSet
-        Dim joine As New DataSet
+        Dim deleted As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -467,8 +467,8 @@ Public Class Quiz
         command.Connection = conne
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
-        dAdapt.Fill(joine)
-        Return joine
+        dAdapt.Fill(deleted)
+        Return deleted
     End Function
 
     ''' <summary>
@@ -476,7 +476,7 @@ Public Class Quiz
     ''' </summary>
     Function Deletgroupbyinst() As DataSet
 
-        Dim joine As New DataSet
+        Dim deleted As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -487,8 +487,8 @@ Public Class Quiz
         command.Connection = conne
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
-        dAdapt.Fill(joine)
-        Return joine
+        dAdapt.Fill(deleted)
+        Return deleted
     End Function
 
     ''' <summary>
@@ -497,7 +497,7 @@ Public Class Quiz
     ''' </summary>
     Function DeletinsCourses() As DataSet
 
-        Dim joine As New DataSet
+        Dim deleted As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -507,15 +507,15 @@ Public Class Quiz
         command.Connection = conne
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
-        dAdapt.Fill(joine)
-        Return joine
+        dAdapt.Fill(deleted)
+        Return deleted
     End Function
     ''' <summary>
     ''' Needs StudentNo, InstructorNo and CourseNo; the DataSet has no tables if the procedure
     ''' selects nothing.
     ''' </summary>
     Function deleteStudent() As DataSet
-        Dim joine As New DataSet
+        Dim deleted As New DataSet
         Dim conne As New SqlConnection(con)
         Dim command As New SqlCommand
         command.CommandType = CommandType.StoredProcedure
@@ -526,8 +526,8 @@ Public Class Quiz
         command.Connection = conne
         Dim dAdapt As New SqlDataAdapter
         dAdapt.SelectCommand = command
-        dAdapt.Fill(joine)
-        Return joine
+        dAdapt.Fill(deleted)
+        Return deleted
 
     End Function
     ''' <summary>
